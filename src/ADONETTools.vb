@@ -414,7 +414,6 @@ Public Class ADONETTools
             ' including a lost connection or missing rights, gives False.
             rs.Open("SELECT * FROM " & pTable & " WHERE 1=2", pADONETcn, Nothing)
             rs.Close()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
             rs = Nothing
             Return True
         Catch ex As Exception
@@ -457,7 +456,7 @@ Public Class ADONETTools
                                                          Objets.StrClean(pDataBaseName, False) & _
                                                         "' AND ""PROCEDURE_NAME"" = '" & Objets.StrClean(pProcedureName, False) & "'", pADOCn, Nothing)
             Case en_DataServerTypes.MySQL
-                tbLoc.Open("SELECT 1 FROM `information_schema`.`PARAMETERS` WHERE `ROUTINE_TYPE` = 'PROCEDURE' AND `SPECIFIC_SCHEMA` = '" & _
+                tbLoc.Open("SELECT 1 FROM `information_schema`.`ROUTINES` WHERE `ROUTINE_TYPE` = 'PROCEDURE' AND `ROUTINE_SCHEMA` = '" & _
                                                          Objets.StrClean(pDataBaseName, False) & _
                                                         "' AND `SPECIFIC_NAME` = '" & Objets.StrClean(pProcedureName, False) & "'", pADOCn, Nothing)
             Case Else
@@ -481,7 +480,7 @@ Public Class ADONETTools
                                                          Objets.StrClean(pDataBaseName, False) & _
                                                         "' AND ""FUNCTION_NAME"" = '" & Objets.StrClean(pFunctionName, False) & "'", pADOCn, Nothing)
             Case en_DataServerTypes.MySQL
-                tbLoc.Open("SELECT 1 FROM `information_schema`.`ROUTINES` WHERE `ROUTINE_TYPE` = 'FUNCTION' AND `SPECIFIC_SCHEMA` = '" & _
+                tbLoc.Open("SELECT 1 FROM `information_schema`.`ROUTINES` WHERE `ROUTINE_TYPE` = 'FUNCTION' AND `ROUTINE_SCHEMA` = '" & _
                                                          Objets.StrClean(pDataBaseName, False) & _
                                                         "' AND `SPECIFIC_NAME` = '" & Objets.StrClean(pFunctionName, False) & "'", pADOCn, Nothing)
             Case Else
@@ -640,9 +639,9 @@ Public Class ADONETTools
             Cmd.Remove(0, Cmd.Length)
             Cmd.Append(") VALUES (")
             For i = 0 To NbColonnes
-                ' Columns with type code 128 or 204 are left out of the INSERT, though CREATE
-                ' TABLE above still defines them.
-                If rs.Fields(i).Type <> 128 And rs.Fields(i).Type <> 204 Then
+                ' BINARY and VARBINARY columns are left out of the INSERT, though CREATE TABLE
+                ' above still defines them.
+                If rs.Fields(i).Type <> "BINARY" And rs.Fields(i).Type <> "VARBINARY" Then
                     NomChamp = Objets.CleanNomChamp(rs.Fields(i).Name)
                     Valeur = rs.Fields(i).Value
                     If NomChamp.Length > 0 Then
@@ -673,14 +672,15 @@ Public Class ADONETTools
                                 Cmd.Append("NULL,")
                             Else
                                 ' The time part is dropped in both formats. 5 March 2021 becomes
-                                ' #03/05/2021# in Access mode and 05/03/2021 otherwise.
+                                ' #03/05/2021# in Access mode and '05/03/2021' otherwise.
                                 If IsAdChar Then
                                     Cmd.Append("#")
                                     Cmd.Append(Format(Valeur, "MM/dd/yyyy"))
                                     Cmd.Append("#,")
                                 Else
+                                    Cmd.Append("'")
                                     Cmd.Append(Format(Valeur, "dd/MM/yyyy"))
-                                    Cmd.Append(",")
+                                    Cmd.Append("',")
                                 End If
                             End If
                         Else
