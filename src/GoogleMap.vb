@@ -21,6 +21,8 @@ Public Class GoogleMap
         Dim receiveStream As IO.Stream = wrp.GetResponseStream()
         Dim readStream As New IO.StreamReader(receiveStream, System.Text.Encoding.GetEncoding("iso-8859-1"))
         Dim StrXml As String = readStream.ReadToEnd()
+        ' Closing the response frees its connection; Mono lets only two stay open per host.
+        wrp.Close()
         StrXml = StrXml.Trim()
         Xml.InnerXml = Objets.StrCleanInnerXML(StrXml, False)
 
