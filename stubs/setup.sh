@@ -46,6 +46,6 @@ odbcinst -q -d -n HDBODBC >/dev/null 2>&1 || odbcinst -i -d -f hdbodbc.ini >/dev
 
 # Stand-in : géocodeur, proxy HTTP sur 127.0.0.1:${GEOCODER_PORT:-8089}
 dotnet build geocoder -nologo -v q
-if ! (exec 3<>/dev/tcp/127.0.0.1/"${GEOCODER_PORT:-8089}") 2>/dev/null; then
+if ! pgrep -f "geocoder.exe ${GEOCODER_PORT:-8089}" >/dev/null; then
     setsid nohup mono geocoder/bin/Debug/net48/geocoder.exe "${GEOCODER_PORT:-8089}" >/dev/null 2>&1 &
 fi

@@ -16,18 +16,26 @@ Public Class CatalogueTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' cat_t, cat_p, cat_f et cat_v existent chacun dans pBase, et seulement sous leur sorte.
+    ''' </summary>
+    Private Shared Sub VerifierObjets(pCnx As OdbcConnection, pBase As String, pType As en_DataServerTypes)
+        Assert.True(TableExists(pCnx, pBase, "cat_t", pType))
+        Assert.True(ProcedureExists(pCnx, pBase, "cat_p", pType))
+        Assert.True(FunctionExists(pCnx, pBase, "cat_f", pType))
+        Assert.True(ViewExists(pCnx, pBase, "cat_v", pType))
+        Assert.False(TableExists(pCnx, pBase, "cat_absente", pType))
+        Assert.False(ProcedureExists(pCnx, pBase, "cat_f", pType))
+        Assert.False(FunctionExists(pCnx, pBase, "cat_p", pType))
+        Assert.False(ViewExists(pCnx, pBase, "cat_t", pType))
+    End Sub
+
     <Fact>
     Public Sub ObjetsSQLServerParDefaut()
         Using Cnx = OuvrirPostgreSQL()
             CreerObjetsPostgreSQL(Cnx)
-            Assert.True(TableExists(Cnx, "obsatix", "cat_t"))
-            Assert.True(ProcedureExists(Cnx, "obsatix", "cat_p"))
-            Assert.True(FunctionExists(Cnx, "obsatix", "cat_f"))
-            Assert.True(ViewExists(Cnx, "obsatix", "cat_v"))
+            VerifierObjets(Cnx, "obsatix", en_DataServerTypes.MSSQL)
             Assert.False(TableExists(Cnx, "obsatix", "cat_v"))
-            Assert.False(ProcedureExists(Cnx, "obsatix", "cat_f"))
-            Assert.False(FunctionExists(Cnx, "obsatix", "cat_p"))
-            Assert.False(ViewExists(Cnx, "obsatix", "cat_t"))
         End Using
     End Sub
 
@@ -35,14 +43,8 @@ Public Class CatalogueTests
     Public Sub ObjetsHANA()
         Using Cnx = OuvrirPostgreSQL()
             CreerObjetsPostgreSQL(Cnx)
-            Assert.True(TableExists(Cnx, "public", "cat_t", en_DataServerTypes.HANADB))
-            Assert.True(ProcedureExists(Cnx, "public", "cat_p", en_DataServerTypes.HANADB))
-            Assert.True(FunctionExists(Cnx, "public", "cat_f", en_DataServerTypes.HANADB))
-            Assert.True(ViewExists(Cnx, "public", "cat_v", en_DataServerTypes.HANADB))
+            VerifierObjets(Cnx, "public", en_DataServerTypes.HANADB)
             Assert.False(TableExists(Cnx, "autre", "cat_t", en_DataServerTypes.HANADB))
-            Assert.False(ProcedureExists(Cnx, "public", "cat_f", en_DataServerTypes.HANADB))
-            Assert.False(FunctionExists(Cnx, "public", "cat_p", en_DataServerTypes.HANADB))
-            Assert.False(ViewExists(Cnx, "public", "cat_t", en_DataServerTypes.HANADB))
         End Using
     End Sub
 
@@ -51,13 +53,7 @@ Public Class CatalogueTests
         Using Cnx = OuvrirMariaDB()
             Executer(Cnx, "DROP TABLE IF EXISTS cat_t", "DROP VIEW IF EXISTS cat_v", "DROP PROCEDURE IF EXISTS cat_p", "DROP FUNCTION IF EXISTS cat_f",
                      "CREATE TABLE cat_t (i INT)", "CREATE VIEW cat_v AS SELECT 1 AS i", "CREATE PROCEDURE cat_p() SELECT 1", "CREATE FUNCTION cat_f() RETURNS INT RETURN 1")
-            Assert.True(TableExists(Cnx, "obsatix", "cat_t", en_DataServerTypes.MySQL))
-            Assert.True(ProcedureExists(Cnx, "obsatix", "cat_p", en_DataServerTypes.MySQL))
-            Assert.True(FunctionExists(Cnx, "obsatix", "cat_f", en_DataServerTypes.MySQL))
-            Assert.True(ViewExists(Cnx, "obsatix", "cat_v", en_DataServerTypes.MySQL))
-            Assert.False(TableExists(Cnx, "obsatix", "cat_absente", en_DataServerTypes.MySQL))
-            Assert.False(ProcedureExists(Cnx, "obsatix", "cat_f", en_DataServerTypes.MySQL))
-            Assert.False(FunctionExists(Cnx, "obsatix", "cat_p", en_DataServerTypes.MySQL))
+            VerifierObjets(Cnx, "obsatix", en_DataServerTypes.MySQL)
             Assert.False(ViewExists(Cnx, "autre", "cat_v", en_DataServerTypes.MySQL))
         End Using
     End Sub

@@ -16,7 +16,7 @@ Module Geocoder
             Using Client As TcpClient = Ecoute.AcceptTcpClient()
                 Try
                     Repondre(Client.GetStream())
-                Catch ex As IOException
+                Catch ex As Exception
                     Console.Error.WriteLine(ex.Message)
                 End Try
             End Using
