@@ -24,8 +24,7 @@ if ! mysqladmin ping >/dev/null 2>&1; then
 fi
 mysql -e "CREATE DATABASE IF NOT EXISTS obsatix;
  CREATE USER IF NOT EXISTS 'obsatix'@'localhost' IDENTIFIED BY 'obsatix';
- GRANT ALL ON obsatix.* TO 'obsatix'@'localhost';
- GRANT SELECT ON mysql.proc TO 'obsatix'@'localhost';"
+ GRANT ALL ON obsatix.* TO 'obsatix'@'localhost';"
 
 # PostgreSQL
 PGVER=$(ls /usr/lib/postgresql | sort -n | tail -1)
