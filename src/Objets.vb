@@ -78,9 +78,10 @@ Public Class Objets
     ''' </summary>
     Public Shared Sub WinFormLoadSizePos(pForm As Form, pSuffixe As String, pPositionSeule As Boolean)
         Dim Section As String = pForm.Name & pSuffixe
-        If GetSetting(NomApplication, Section, "Left") = "" Then Exit Sub
+        Dim Gauche As String = GetSetting(NomApplication, Section, "Left")
+        If Gauche = "" Then Exit Sub
         pForm.StartPosition = FormStartPosition.Manual
-        pForm.Location = New Drawing.Point(CInt(GetSetting(NomApplication, Section, "Left")), CInt(GetSetting(NomApplication, Section, "Top")))
+        pForm.Location = New Drawing.Point(CInt(Gauche), CInt(GetSetting(NomApplication, Section, "Top")))
         If Not pPositionSeule Then pForm.Size = New Drawing.Size(CInt(GetSetting(NomApplication, Section, "Width")), CInt(GetSetting(NomApplication, Section, "Height")))
     End Sub
 
