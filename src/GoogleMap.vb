@@ -16,13 +16,16 @@ Public Class GoogleMap
         ' The timeout is in milliseconds, so the request gives up after three seconds, and the
         ' resulting WebException reaches the caller.
         wr.Timeout = 3000
-        Dim wrp As HttpWebResponse = wr.GetResponse()
-        ' Get the stream associated with the response.
-        Dim receiveStream As IO.Stream = wrp.GetResponseStream()
-        Dim readStream As New IO.StreamReader(receiveStream, System.Text.Encoding.GetEncoding("iso-8859-1"))
-        Dim StrXml As String = readStream.ReadToEnd()
-        ' Closing the response frees its connection; Mono lets only two stay open per host.
-        wrp.Close()
+        Dim StrXml As String
+        ' Disposing the response, even when reading fails, frees its connection; Mono lets only
+        ' two stay open per host.
+        Using wrp As HttpWebResponse = wr.GetResponse()
+            ' Get the stream associated with the response.
+            Dim receiveStream As IO.Stream = wrp.GetResponseStream()
+            Using readStream As New IO.StreamReader(receiveStream, System.Text.Encoding.GetEncoding("iso-8859-1"))
+                StrXml = readStream.ReadToEnd()
+            End Using
+        End Using
         StrXml = StrXml.Trim()
         Xml.InnerXml = Objets.StrCleanInnerXML(StrXml, False)
 
@@ -44,10 +47,12 @@ Public Class GoogleMap
                     Return enXMLStatus.REQUEST_DENIED
                 Case "INVALID_REQUEST"
                     Return enXMLStatus.INVALID_REQUEST
+                Case Else
+                    Return enXMLStatus.INVALID_XML
             End Select
         Catch ex As Exception
             ' Any failure reading the status, such as a missing status node or a Nothing document,
-            ' maps to INVALID_XML instead of throwing.
+            ' maps to INVALID_XML instead of throwing, as does a status not listed above.
             Return enXMLStatus.INVALID_XML
         End Try
     End Function

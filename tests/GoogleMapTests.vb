@@ -22,6 +22,10 @@ Public Class GoogleMapTests
         Assert.Equal("0", XMLGetLongitude(Xml))
         Assert.Equal(enXMLStatus.INVALID_REQUEST, XMLGetStatus(GetGeoCodeXML("")))
         Assert.Equal(enXMLStatus.INVALID_XML, XMLGetStatus(Nothing))
+        ' Un statut hors de la liste n'est pas un succès.
+        Dim Inconnu As New Xml.XmlDocument
+        Inconnu.LoadXml("<GeocodeResponse><status>UNKNOWN_ERROR</status></GeocodeResponse>")
+        Assert.Equal(enXMLStatus.INVALID_XML, XMLGetStatus(Inconnu))
     End Sub
 
 End Class
