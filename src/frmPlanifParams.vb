@@ -226,7 +226,7 @@ Public Class frmPlanifParams
                             MsgBox("Le format des heures doit être HH:mm", MsgBoxStyle.Exclamation, Me.Text)
                             Exit Sub
                         End If
-                        If i > 0 Then
+                        If SPlanifTime <> "" Then
                             SPlanifTime += "|"
                         End If
                         SPlanifTime += (h + "-")
@@ -270,7 +270,7 @@ Public Class frmPlanifParams
                         MsgBox("Le format des heures doit être HH:mm", MsgBoxStyle.Exclamation, Me.Text)
                         Exit Sub
                     End If
-                    If i > 0 Then
+                    If SPlanifTime <> "" Then
                         SPlanifTime += "|"
                     End If
                     SPlanifTime += h
@@ -291,8 +291,9 @@ Public Class frmPlanifParams
                         ' in 1 to 31.
                         For i As Integer = 0 To Me.tPlanifDays.Text.Split(",").Length - 1
                             Dim j As String = Me.tPlanifDays.Text.Split(",")(i).Trim
+                            Dim Jour As Integer
                             If j <> "" Then
-                                If Objets.StrOnlyNums(j, False, False, False) <> j OrElse Integer.Parse(j) < 1 OrElse Integer.Parse(j) > 31 Then
+                                If Objets.StrOnlyNums(j, False, False, False) <> j OrElse Not Integer.TryParse(j, Jour) OrElse Jour < 1 OrElse Jour > 31 Then
                                     MsgBox("Veuillez définir des jours d'exécution valides (séparés par des vigules)", MsgBoxStyle.Exclamation, Me.Text)
                                     Exit Sub
                                 Else

@@ -48,6 +48,8 @@ Public Class FormulairesTests
                                                                            Controle(Of CheckBox)(f, "chDefineRegulAv").Checked = True
                                                                            Controle(Of CheckedListBox)(f, "lWeekDays").SetItemChecked(3, True)
                                                                            Controle(Of CheckedListBox)(f, "lWeekDays").SetItemChecked(0, True)
+                                                                           ' Une première ligne vide ne laisse pas de plage vide.
+                                                                           Controle(Of DataGridView)(f, "lHoraires").Rows.Add()
                                                                            Controle(Of DataGridView)(f, "lHoraires").Rows.Add("08:00", "12:00")
                                                                        End Sub},
             {"Chaque jour à 08:00,20:00", Sub(f) PlanifieA(f, "chaque jour", "08:00", "20:00")},
@@ -56,7 +58,7 @@ Public Class FormulairesTests
                                                        Controle(Of TextBox)(f, "tPlanifDays").Text = "1, 15,,31"
                                                    End Sub},
             {"Chaque semaine le(s) Mardi à 08:00", Sub(f)
-                                                        PlanifieA(f, "chaque semaine", "08:00")
+                                                        PlanifieA(f, "chaque semaine", "", "08:00")
                                                         Controle(Of CheckedListBox)(f, "lWeekDays").SetItemChecked(1, True)
                                                     End Sub},
             {"Une fois le 05/03/2021 à 08:00", Sub(f)
