@@ -156,13 +156,13 @@ Imports System.Runtime.Serialization
 
             SoapFormatter1.Serialize(memStr, Me)
 
-            Return System.Text.Encoding.UTF8.GetString(memStr.GetBuffer())
+            Return System.Text.Encoding.UTF8.GetString(memStr.ToArray())
         End Function
 
         Public Shared Function FromXML(ByVal sXML As String) As ExecutionProperties
             Try
                 Dim SoapFormatter1 As New System.Runtime.Serialization.Formatters.Soap.SoapFormatter
-                Dim bytArray As Byte() = New Byte(sXML.Length * 2) {}
+                Dim bytArray As Byte() = New Byte(System.Text.Encoding.UTF8.GetByteCount(sXML) - 1) {}
 
                 System.Text.Encoding.UTF8.GetBytes(sXML, 0, sXML.Length, bytArray, 0)
 
@@ -208,10 +208,10 @@ Imports System.Runtime.Serialization
                 End If
                 DetailedReturnValue &= " à "
 
-                Dim iPlanifIt As Integer = Me.PlanifTime.Split("|").Length
+                Dim iPlanifIt As Integer = Split(Me.PlanifTime, "|").Length
                 Dim ItemVal1 As String
                 For iCptVal As Integer = 0 To iPlanifIt - 1
-                    ItemVal1 = Me.PlanifTime.Split("|")(iCptVal)
+                    ItemVal1 = Split(Me.PlanifTime, "|")(iCptVal)
                     DetailedReturnValue &= ItemVal1 & ","
                 Next
 

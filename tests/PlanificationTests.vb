@@ -21,8 +21,12 @@ Public Class PlanificationTests
     <Fact>
     Public Sub EnregistreEnXML()
         Dim Xml As New Xml.XmlDocument
-        Xml.LoadXml(Planifie(Planif_Type.Chaque_mois, "1|15", "08:00").ToXML())
-        Assert.Equal("1|15", Xml.GetElementsByTagName("PlanifLe")(0).InnerText)
+        Dim Jours As String = String.Join("|", Enumerable.Range(1, 31))
+        Dim Texte As String = Planifie(Planif_Type.Chaque_mois, Jours, "08:00").ToXML()
+        ' Rien après le XML : ni octets nuls ni reste du tampon.
+        Assert.Equal(">"c, Texte.TrimEnd().Last())
+        Xml.LoadXml(Texte)
+        Assert.Equal(Jours, Xml.GetElementsByTagName("PlanifLe")(0).InnerText)
         Assert.Equal("chaque mois", Xml.GetElementsByTagName("PlanifType")(0).InnerText)
     End Sub
 
