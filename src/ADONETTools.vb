@@ -230,7 +230,8 @@ Public Class ADONETTools
         End If
         reader = Nothing
         db = Nothing
-        Ligne = ""
+        ' Nothing, so a file that cannot be opened or read leaves the loop below at once.
+        Ligne = Nothing
         reader = New IO.StreamReader(pFichierScript)
         Ligne = reader.ReadLine
         While Not Ligne Is Nothing

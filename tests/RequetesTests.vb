@@ -26,6 +26,8 @@ Public Class RequetesTests
             SqlExecute(Cnx, "DROP TABLE script_e")
             SqlExecuteScript(Cnx, Fichier, True)
             Assert.Equal("3", GetSelect(Cnx, "SELECT i FROM script_e"))
+            ' Un fichier absent ne fait rien quand les erreurs sont ignorées.
+            Assert.True(Threading.Tasks.Task.Run(Sub() SqlExecuteScript(Cnx, Fichier & ".absent", True)).Wait(10000))
             ' pIgnoreFail avale l'erreur d'une instruction.
             SqlExecute(Cnx, "INSERT INTO absente VALUES (1)", pIgnoreFail:=True)
         End Using
