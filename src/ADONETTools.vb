@@ -917,9 +917,9 @@ Emergency_Exit:
                     _Command.Parameters.Add(pParamName, pForceParamType, pForceParamSize)
                 End If
             End If
-            ' A late-bound comparison with Nothing is also true for 0, an empty string and
-            ' Date.MinValue, so these values are sent as DBNull as well.
-            If pParamValue = Nothing Then
+            ' Nothing, and the unset Date (Date.MinValue), are sent as DBNull; 0 and an empty string
+            ' are sent as they are.
+            If pParamValue Is Nothing OrElse (TypeOf pParamValue Is Date AndAlso pParamValue = Nothing) Then
                 _Command.Parameters.Item(pParamName).Value = DBNull.Value
             Else
                 _Command.Parameters.Item(pParamName).Value = pParamValue

@@ -48,9 +48,13 @@ Public Class StatementTests
             Assert.Equal(5, Stmt.Command.Parameters("texte").Value)
             Assert.Equal(OdbcType.DateTime, Stmt.Command.Parameters("date").OdbcType)
             Assert.Equal(OdbcType.Double, Stmt.Command.Parameters("nombre").OdbcType)
-            ' 0 est envoyé comme NULL.
+            ' 0 et "" sont envoyés tels quels ; seul Nothing devient NULL.
             Stmt.SetParams("nombre", 0)
-            Assert.Equal(DBNull.Value, Stmt.Command.Parameters("nombre").Value)
+            Assert.Equal(0, Stmt.Command.Parameters("nombre").Value)
+            Stmt.SetParams("texte", "")
+            Assert.Equal("", Stmt.Command.Parameters("texte").Value)
+            Stmt.SetParams("texte", Nothing)
+            Assert.Equal(DBNull.Value, Stmt.Command.Parameters("texte").Value)
             Statement.remove("stmt_types")
         End Using
     End Sub
