@@ -552,6 +552,7 @@ Public Class ADONETTools
         Dim Cmd As StringBuilder
         Dim Nb As Long = 0
         Dim sourceTableActual As String
+        Dim Appel As IAsyncResult = Nothing
 
         CptRetry = 0
 
@@ -702,6 +703,10 @@ Public Class ADONETTools
             If Not Ferme Then CmdSql = Left(CmdSql, Len(CmdSql) - 2)
             Ferme = True
 
+            ' The background INSERT of the previous row is awaited here, while ReqInsert still holds
+            ' it, so its failure goes through the handler below like a synchronous one.
+            AttendreInsertion(ADOdestination, Appel)
+
             ' Drops the trailing comma of the last value. For columns A and B, this gives "INSERT
             ' INTO [T] ( [A],  [B]) VALUES ('x',1)".
             ReqInsert = CmdSql & Cmd.ToString(0, Cmd.Length - 1) & ")"
@@ -711,11 +716,9 @@ Public Class ADONETTools
             If pForceMonoThread Then
                 ADONETTools.SqlExecute(ADOdestination, ReqInsert)
             Else
-                ' The statement is queued to the thread pool and never awaited. Its failures only
-                ' reach Background_Execute_Return and LastErrorString, never pColErreurs or the
-                ' result of CopyTable, and thread-pool order does not guarantee rows arrive in
-                ' read order.
-                Background_Execute.BeginInvoke(ADOdestination, ReqInsert, Nothing, Nothing)
+                ' The statement runs on the thread pool while the next row is built, and is awaited
+                ' before the next INSERT or the end of the copy, so rows arrive in read order.
+                Appel = Background_Execute.BeginInvoke(ADOdestination, ReqInsert, Nothing, Nothing)
             End If
 
             Nb = Nb + 1
@@ -727,6 +730,7 @@ Public Class ADONETTools
 
             rs.MoveNext()
         End While
+        AttendreInsertion(ADOdestination, Appel)
 
         rs.Close()
 
@@ -769,6 +773,17 @@ Emergency_Exit:
         End If
         CopyTable = False
     End Function
+
+    ''' <summary>
+    ''' Waits for the INSERT that CopyTable queued to Background_Execute, if any, and throws when
+    ''' it failed.
+    ''' </summary>
+    Private Shared Sub AttendreInsertion(ByRef pADONETdestination As OdbcConnection, ByRef pAppel As IAsyncResult)
+        If pAppel Is Nothing Then Exit Sub
+        Background_Execute.EndInvoke(pADONETdestination, pAppel)
+        pAppel = Nothing
+        If Background_Execute_Return = enBackground_Execute_Return.Failed Then Throw New Exception(LastErrorString)
+    End Sub
     Public Shared Background_Execute_Return As enBackground_Execute_Return
     Public Enum enBackground_Execute_Return
         Running = 0

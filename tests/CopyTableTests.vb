@@ -77,11 +77,15 @@ Public Class CopyTableTests
         Using Cnx = Source()
             Executer(Cnx, "DROP TABLE IF EXISTS copie_dst")
             Assert.True(Copier(Cnx, pForceMonoThread:=False))
-            Dim Limite = Now.AddSeconds(10)
-            While Lire(Cnx, "SELECT * FROM copie_dst").Rows.Count < 3 AndAlso Now < Limite
-                Threading.Thread.Sleep(50)
-            End While
+            ' Toutes les lignes sont là quand CopyTable rend la main.
             Assert.Equal("l'eau;1;1.5;05/03/2021|b;2;0;|;3;2.25;31/12/2020", Destination(Cnx))
+            ' Une insertion refusée est dans la liste des erreurs, avec son instruction.
+            Executer(Cnx, "ALTER TABLE copie_dst ADD CHECK (n <> 2) NOT VALID")
+            Dim Erreurs As New Collection
+            Assert.True(Copier(Cnx, pAppend:=True, pColErreurs:=Erreurs, pForceMonoThread:=False))
+            Assert.Equal(1, Erreurs.Count)
+            Assert.Contains("'b', 2", CType(Erreurs(1), sErreurCopie).Requete)
+            Assert.Equal(5, Lire(Cnx, "SELECT * FROM copie_dst").Rows.Count)
         End Using
     End Sub
 
