@@ -24,6 +24,18 @@ Public Class CopyTableTests
         Return String.Join("|", Lire(pCnx, "SELECT * FROM copie_dst ORDER BY n").Rows.Cast(Of DataRow).Select(Function(r) String.Join(";", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, Format(v, "dd/MM/yyyy"), Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))))))
     End Function
 
+    ''' <summary>
+    ''' Ajoute la source à copie_dst, qui refuse n = 2 : la ligne refusée est seule dans la liste
+    ''' des erreurs, avec son instruction, et les autres sont copiées.
+    ''' </summary>
+    Private Shared Sub VerifierErreurListee(pCnx As OdbcConnection, pForceMonoThread As Boolean, pLignesAttendues As Integer)
+        Dim Erreurs As New Collection
+        Assert.True(Copier(pCnx, pAppend:=True, pColErreurs:=Erreurs, pForceMonoThread:=pForceMonoThread))
+        Assert.Equal(1, Erreurs.Count)
+        Assert.Contains("'b', 2", CType(Erreurs(1), sErreurCopie).Requete)
+        Assert.Equal(pLignesAttendues, Lire(pCnx, "SELECT * FROM copie_dst").Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub RecreeLaTableDestination()
         Using Cnx = Source()
@@ -62,11 +74,7 @@ Public Class CopyTableTests
     Public Sub ListeDesErreurs()
         Using Cnx = Source()
             Executer(Cnx, "DROP TABLE IF EXISTS copie_dst", "CREATE TABLE copie_dst (nom text, n int4 CHECK (n <> 2), prix numeric, jour date)")
-            Dim Erreurs As New Collection
-            Assert.True(Copier(Cnx, pAppend:=True, pColErreurs:=Erreurs))
-            Assert.Equal(1, Erreurs.Count)
-            Assert.Contains("'b', 2", CType(Erreurs(1), sErreurCopie).Requete)
-            Assert.Equal(2, Lire(Cnx, "SELECT * FROM copie_dst").Rows.Count)
+            VerifierErreurListee(Cnx, True, 2)
             ' Sans liste, la première erreur arrête la copie.
             Assert.False(Copier(Cnx, pAppend:=True))
         End Using
@@ -81,11 +89,7 @@ Public Class CopyTableTests
             Assert.Equal("l'eau;1;1.5;05/03/2021|b;2;0;|;3;2.25;31/12/2020", Destination(Cnx))
             ' Une insertion refusée est dans la liste des erreurs, avec son instruction.
             Executer(Cnx, "ALTER TABLE copie_dst ADD CHECK (n <> 2) NOT VALID")
-            Dim Erreurs As New Collection
-            Assert.True(Copier(Cnx, pAppend:=True, pColErreurs:=Erreurs, pForceMonoThread:=False))
-            Assert.Equal(1, Erreurs.Count)
-            Assert.Contains("'b', 2", CType(Erreurs(1), sErreurCopie).Requete)
-            Assert.Equal(5, Lire(Cnx, "SELECT * FROM copie_dst").Rows.Count)
+            VerifierErreurListee(Cnx, False, 5)
         End Using
     End Sub
 
