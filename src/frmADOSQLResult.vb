@@ -7,12 +7,12 @@ Public Class frmADOSQLResult
     Private SQLRequest As String
 
     Private AutoResize As Boolean
-    Private Sub frmSQLResult_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmADOSQLResult_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Objets.WinFormSaveSizePos(Me, "", False)
         Objets.DGVSaveColsSize(Me, dgvSQLResult, "", False)
     End Sub
 
-    Private Sub frmReqResult_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+    Private Sub frmADOSQLResult_Load(sender As Object, e As System.EventArgs) Handles Me.Load
         Try
             Objets.WinFormLoadSizePos(Me, "", False)
 

@@ -67,7 +67,7 @@ Public Class frmPlanifParams
     ''' All mode switches funnel here, so setting Checked or Text during Load also refreshes the
     ''' layout.
     ''' </summary>
-    Private Sub chDefinePlage_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chDefineRegulAv.CheckedChanged
+    Private Sub chDefineRegulAv_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chDefineRegulAv.CheckedChanged
         ActivateItems()
     End Sub
 
