@@ -135,9 +135,9 @@ Public Class frmPlanifParams
                 If Me.Prop.PlanifTime.ToString <> "" Then
                     ' Regular mode stores "start-end" pairs joined by "|", e.g.
                     ' "08:00-12:00|14:00-18:00" gives two rows.
-                    Dim nbOfTime As Integer = Me.Prop.PlanifTime.ToString.Split("|").Length
+                    Dim nbOfTime As Integer = Me.Prop.PlanifTime.Split("|").Length
                     For i As Integer = 0 To nbOfTime - 1
-                        Dim s As String = Me.Prop.PlanifTime.ToString.Split("|")(i)
+                        Dim s As String = Me.Prop.PlanifTime.Split("|")(i)
                         ' Rows.Add inserts before the blank new-row line, so the added row sits at
                         ' index i.
                         Me.lHoraires.Rows.Add()
@@ -174,9 +174,9 @@ Public Class frmPlanifParams
             End Select
             'Horaires
             If Me.Prop.PlanifTime <> "" Then
-                Dim nbOfTime As Integer = Me.Prop.PlanifTime.ToString.Split("|").Length
+                Dim nbOfTime As Integer = Me.Prop.PlanifTime.Split("|").Length
                 For i As Integer = 0 To nbOfTime - 1
-                    Dim s As String = Me.Prop.PlanifTime.ToString.Split("|")(i)
+                    Dim s As String = Me.Prop.PlanifTime.Split("|")(i)
                     Me.lHoraires.Rows.Add()
                     ' Fixed-time mode stores start times only, e.g. "08:00|20:00".
                     Me.lHoraires("DebH", i).Value = s
@@ -229,14 +229,14 @@ Public Class frmPlanifParams
                         If SPlanifTime <> "" Then
                             SPlanifTime += "|"
                         End If
-                        SPlanifTime += (h + "-")
+                        SPlanifTime += h + "-"
                         h = CStr(Me.lHoraires("FinH", i).Value)
                         'vérification du format de l'heure
                         If h.Length <> 5 OrElse h.Substring(2, 1) <> ":" OrElse ((Not Integer.TryParse(h.Substring(0, 2), resuH)) OrElse (Not Integer.TryParse(h.Substring(3, 2), resuH))) Then
                             MsgBox("Le format des heures doit être HH:mm", MsgBoxStyle.Exclamation, Me.Text)
                             Exit Sub
                         End If
-                        SPlanifTime += (h)
+                        SPlanifTime += h
                     End If
 
                 Next
@@ -303,7 +303,7 @@ Public Class frmPlanifParams
                         Next
                         If SDays <> "" Then
                             ' Drops the trailing "|" added after the last day.
-                            SDays = CType(SDays, Object).Substring(0, SDays.Length - 1)
+                            SDays = SDays.Substring(0, SDays.Length - 1)
                         End If
                         ' A text holding only commas or spaces gives no day and is rejected.
                         If SDays = "" Then
