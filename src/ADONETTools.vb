@@ -163,22 +163,22 @@ Public Class ADONETTools
     End Function
 
     Public Shared Function CreateADONETCnx(pCnxType As Type, pServer As String, pLogin As String, pPassword As String, pAuthWin As Boolean, Optional pDB As String = Nothing) As IDbConnection
-        Dim pCnxStr As String
+        Dim CnxStr As String
 
         ' No server type is passed, so ODBC connections get the MSSQL2012 provider unless the
         ' server uses the HANA DB@host:30013 form.
-        pCnxStr = GetConnectionStringFromParameters(pCnxType, pServer, pLogin, pPassword, pAuthWin, pDB)
+        CnxStr = GetConnectionStringFromParameters(pCnxType, pServer, pLogin, pPassword, pAuthWin, pDB)
 
-        Return CreateADONETCnx(pCnxType, pCnxStr)
+        Return CreateADONETCnx(pCnxType, CnxStr)
     End Function
 
     Public Shared Function CreateADONETCnx(pCnxType As Type, pCnxString As String) As IDbConnection
-        Dim pADONETCN As IDbConnection
+        Dim ADONETCn As IDbConnection
         ' The type needs a constructor taking a single connection string. The connection is
         ' returned open, and the caller closes it.
-        pADONETCN = Activator.CreateInstance(pCnxType, New Object() {pCnxString})
-        pADONETCN.Open()
-        Return pADONETCN
+        ADONETCn = Activator.CreateInstance(pCnxType, New Object() {pCnxString})
+        ADONETCn.Open()
+        Return ADONETCn
     End Function
 
 
